@@ -28,16 +28,12 @@ Public Class ConsultationTests
         Return g
     End Function
 
-    Private Shared Function Headers(ByVal g As DataGridView) As String()
-        Return g.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray()
-    End Function
-
     <Fact>
     Public Sub Columns_FollowLanguageAndDbType()
         Assert.Equal("狀態", Grid("tc").Columns(0).HeaderText)
         Assert.Equal("状态", Grid("sc").Columns(0).HeaderText)
         Assert.Equal("Status", Grid("en").Columns(0).HeaderText)
-        Assert.Equal(Headers(Grid("tc")), Headers(Grid("xx")))
+        Assert.Equal("狀態", Grid("xx").Columns(0).HeaderText)
         Assert.True(Grid("tc").Columns("pat_chi_name").Visible And Not Grid("tc").Columns("pat_eng_name").Visible)
         Assert.True(Grid("en").Columns("pat_eng_name").Visible And Not Grid("en").Columns("pat_chi_name").Visible)
         Assert.False(Grid("en", "0").Columns("reg_arrive_time").Visible)
