@@ -87,8 +87,9 @@ Public Class ConsultationTests
     Public Sub UpdateStatus_ByQueueControl()
         AddReg("T-U1", "S-U")
         Assert.True(New clsucConsultation("tc", 0).updateStatus("T-U1", "Dr Lee"))
-        Assert.Equal(2, Reg("T-U1")("reg_status"))
-        Assert.Equal("Dr Lee", Reg("T-U1")("reg_status_by"))
+        Dim r = Reg("T-U1")
+        Assert.Equal(2, r("reg_status"))
+        Assert.Equal("Dr Lee", r("reg_status_by"))
     End Sub
 
     <Fact>
@@ -99,8 +100,9 @@ Public Class ConsultationTests
         Dim r = Reg("T-U2")
         Assert.Equal({"3", "李醫師", "李医师", "Dr Lee", "C-9", "S-9"}, {r("reg_status").ToString, r("reg_cmp_name_tc"), r("reg_cmp_name_sc"), r("reg_cmp_name_en"), r("reg_cmp_code"), r("reg_staff_no")})
         Assert.True(c.updateStatus("T-U2", 2, "a", "b", "c", pdb:=New DLL_Connection.clsDB))
-        Assert.Equal(2, Reg("T-U2")("reg_status"))
-        Assert.Equal("C-9", Reg("T-U2")("reg_cmp_code"))
+        r = Reg("T-U2")
+        Assert.Equal(2, r("reg_status"))
+        Assert.Equal("C-9", r("reg_cmp_code"))
     End Sub
 
     <Fact>
