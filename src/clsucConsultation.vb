@@ -151,6 +151,7 @@ Public Class clsucConsultation
             End If
 
         Catch ex As Exception
+            EL.errLog(ex)
             Return 3
         End Try
 

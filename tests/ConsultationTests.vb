@@ -81,6 +81,16 @@ Public Class ConsultationTests
         c.insertTempStatus("T-T1", 2)
         c.insertTempStatus("T-T1", 4)
         Assert.Equal(4, c.GetTempStatus("T-T1"))
+        ' A failed look-up still gives 3, and is logged.
+        Dim log = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ErrorLog.txt")
+        IO.File.Delete(log)
+        Query("RENAME TABLE reg_temp_status TO reg_temp_status_off")
+        Try
+            Assert.Equal(3, c.GetTempStatus("T-T1"))
+        Finally
+            Query("RENAME TABLE reg_temp_status_off TO reg_temp_status")
+        End Try
+        Assert.Contains("reg_temp_status", IO.File.ReadAllText(log))
     End Sub
 
     <Fact>
