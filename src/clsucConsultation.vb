@@ -137,9 +137,7 @@ Public Class clsucConsultation
 
     Public Function GetTempStatus(ByVal psRegNo As String) As Integer
         Try
-            Dim iStatus As Integer = 0
-            Dim pdb As New DLL_Connection.clsDB
-            pdb = GetTempStatusID(psRegNo)
+            Dim pdb As DLL_Connection.clsDB = GetTempStatusID(psRegNo)
             If pdb.DataView.Count > 0 Then
                 ' The last row of the view is taken as the current status, so this depends on the
                 ' query returning rows oldest first.
