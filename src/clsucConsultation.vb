@@ -39,7 +39,7 @@ Public Class clsucConsultation
                 GV.addColumn(pgrdConsultList, "英文姓名", "pat_eng_name", 185, 0, False, True, 1)
                 ' The arrival time column is visible only when the database type is "1". With the
                 ' default "0" it is hidden.
-                GV.addColumn(pgrdConsultList, "掛號(到診)", "reg_arrive_time", 120, 0, IIf(dbType = 1, True, False), True, 1)
+                GV.addColumn(pgrdConsultList, "掛號(到診)", "reg_arrive_time", 120, 0, dbType = 1, True, 1)
                 GV.addColumn(pgrdConsultList, "登記醫師", "reg_cmp_name", 120, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "診次", "pat_consult_count", 65, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "CMPID", "reg_cmp_code", 65, 0, False, True, 1)
@@ -53,7 +53,7 @@ Public Class clsucConsultation
                 GV.addColumn(pgrdConsultList, "病人编号", "pat_id", 125, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "中文姓名", "pat_chi_name", 185, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "英文姓名", "pat_eng_name", 175, 0, False, True, 1)
-                GV.addColumn(pgrdConsultList, "挂号(到诊)", "reg_arrive_time", 120, 0, IIf(dbType = 1, True, False), True, 1)
+                GV.addColumn(pgrdConsultList, "挂号(到诊)", "reg_arrive_time", 120, 0, dbType = 1, True, 1)
                 GV.addColumn(pgrdConsultList, "登记医师", "reg_cmp_name", 120, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "诊次", "pat_consult_count", 65, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "CMPID", "reg_cmp_code", 65, 0, False, True, 1)
@@ -68,7 +68,7 @@ Public Class clsucConsultation
                 ' the Chinese layouts.
                 GV.addColumn(pgrdConsultList, "Patient Name", "pat_chi_name", 185, 0, False, True, 1)
                 GV.addColumn(pgrdConsultList, "Patient Name", "pat_eng_name", 185, 0, True, True, 1)
-                GV.addColumn(pgrdConsultList, "Arrival Time", "reg_arrive_time", 120, 0, IIf(dbType = 1, True, False), True, 1)
+                GV.addColumn(pgrdConsultList, "Arrival Time", "reg_arrive_time", 120, 0, dbType = 1, True, 1)
                 GV.addColumn(pgrdConsultList, "CMP", "reg_cmp_name", 120, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "Visited", "pat_consult_count", 70, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "CMPID", "reg_cmp_code", 65, 0, False, True, 1)
@@ -82,7 +82,7 @@ Public Class clsucConsultation
                 GV.addColumn(pgrdConsultList, "病人編號", "pat_id", 125, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "病人姓名", "pat_chi_name", 185, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "英文姓名", "pat_eng_name", 185, 0, False, True, 1)
-                GV.addColumn(pgrdConsultList, "掛號(到診)", "reg_arrive_time", 120, 0, IIf(dbType = 1, True, False), True, 1)
+                GV.addColumn(pgrdConsultList, "掛號(到診)", "reg_arrive_time", 120, 0, dbType = 1, True, 1)
                 GV.addColumn(pgrdConsultList, "登記醫師", "reg_cmp_name", 120, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "診次", "pat_consult_count", 65, 0, True, True, 1)
                 GV.addColumn(pgrdConsultList, "CMPID", "reg_cmp_code", 65, 0, False, True, 1)
