@@ -14,7 +14,7 @@ Public Class clsucConsultation
     Dim cSelectForeColor As System.Drawing.Color = Color.LightSalmon
     Dim dbType As String
     Dim msLang As String = "tc"
-    Dim miGuard As String = 0
+    Dim miGuard As Integer = 0
 
     ''' <summary>
     ''' The database type defaults to "0", the value that turns on name decryption in
